@@ -90,14 +90,15 @@ Public Class migrate
         '- Log on the Favorites Component again to obtain the license
         '- key for our web site license
         '------------------------------------------------------------
-        Dim phaseIILogonService As New localhost2.Logon
+        Dim phaseIILogonService As New FavoritesServerControl.com.seltarel.www.Logon
         phaseIILogonService.Url = System.Configuration.ConfigurationSettings.AppSettings.Item("FavoritesServiceLogonServiceUrl")
-        LicenseKey = phaseIILogonService.LicenseeKeyLogon(System.Configuration.ConfigurationSettings.AppSettings.Item("FavoritesServiceLicenseeName"), System.Configuration.ConfigurationSettings.AppSettings.Item("FavoritesServiceLicenseePassword"))
+        LicenseKey = phaseIILogonService.Logon(System.Configuration.ConfigurationSettings.AppSettings.Item("FavoritesServiceLicenseeName"), System.Configuration.ConfigurationSettings.AppSettings.Item("FavoritesServiceLicenseePassword"))
 
         '---------------------------
         '- Begin migrating favorites
         '---------------------------
         Phase2Account = New localhost.Account2
+        Phase2Account.Url = System.Configuration.ConfigurationSettings.AppSettings.Item("FavoritesServiceAccountServiceUrl")
         UserHeader.passportID = Page.User.Identity.Name
         LicenseKeyHeader.licenseeKey = LicenseKey
 

@@ -122,7 +122,7 @@ Public Class FavoritesServerControl
         Try
             Dim LicenseeName As String = ConfigurationSettings.AppSettings("FavoritesServiceLicenseeName")
             Dim LicenseePassword As String = ConfigurationSettings.AppSettings("FavoritesServiceLicenseePassword")
-            LicenseKey = LogonProxy.LogonMe(LicenseeName, LicenseePassword)
+            LicenseKey = LogonProxy.Logon(LicenseeName, LicenseePassword)
             Page.Application("FavoritesServerControl_LicenseKey") = LicenseKey
             GetLicenseKey = True
         Catch e As SoapException

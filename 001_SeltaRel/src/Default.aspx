@@ -1,0 +1,20 @@
+<%@ Page Inherits="SeltaRel._Default" %>
+<%@ Register TagPrefix="SeltaRel" TagName="Banner" Src="SeltaRelBanner.ascx" %>
+<%@ Register TagPrefix="SeltaRel" TagName="BaseMenu" Src="SeltaRelBaseMenu.ascx" %>
+<%@ Register TagPrefix="SeltaRel" TagName="Footer" Src="SeltaRelFooter.ascx" %>
+<%@ Register TagPrefix="Favorites" Namespace="FavoritesServerControl" Assembly="FavoritesServerControl" %>
+<html>
+<head><title>SeltaRel Home</title></head>
+<body>
+<form id="Form1" method="post" runat="server">
+<SeltaRel:Banner id="Banner" runat="server" />
+<table width="100%">
+<tr>
+<td valign="top"><SeltaRel:BaseMenu id="LeftMenu" runat="server" /></td>
+<td valign="top"><Favorites:FavoritesServerControl id="FavoritesServerControl1" runat="server" /></td>
+</tr>
+</table>
+<SeltaRel:Footer id="Footer" runat="server" />
+</form>
+</body>
+</html>

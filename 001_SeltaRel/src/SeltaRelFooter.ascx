@@ -1,0 +1,3 @@
+<%@ Control Inherits="SeltaRel.SeltaRelFooter" %>
+<hr>
+<small>SeltaRel</small>

@@ -1,0 +1,2 @@
+<%@ Control Inherits="SeltaRel.SeltaRelSignInBanner" %>
+<asp:PlaceHolder id="PlaceHolder1" runat="server" />

@@ -661,6 +661,9 @@ Public Class FavoritesServerControl
         writer.RenderBeginTag(HtmlTextWriterTag.Td)
         If PromptToAddUser Then
             writer.Write("Please validate your Microsoft® .NET Passport email address for the Favorites Service.")
+            If Not DisplayStatus Is Nothing Then
+                writer.Write("<br>" & DisplayStatus)
+            End If
             writer.RenderEndTag()
             writer.RenderEndTag()
             writer.RenderBeginTag(HtmlTextWriterTag.Tr)

@@ -58,7 +58,7 @@ Public Class Logon
         Dim LogonService As SSFPublic.localhost1.Logon
         Dim ReturnPage As String
         Dim FavoritesKey As String
-        If Session("LogonReturnPage") = "URIReport.aspx" Or Session("logonReturnPage") = "UsageReport.aspx" Then
+        If Session("LogonReturnPage") = "URIReport.aspx" Or Session("LogonReturnPage") = "UsageReport.aspx" Then
 
             LogonService = New SSFPublic.localhost1.Logon
             LogonService.Url = System.Configuration.ConfigurationSettings.AppSettings("FavoritesServiceLogonServiceUrl")

@@ -163,7 +163,7 @@ Public Class Account2
     Public Function AddFavorite(ByVal FriendlyName As String, ByVal uri As String, ByVal ParentID As Integer) As <SoapElement("Result")> Integer
         Return CInt(Run("AddFavorite", PassportID, Function(Person)
                                                       Dim Parent As XmlElement = Find(Person, "Category", ParentID)
-                                                      If uri Is Nothing OrElse Not System.Uri.IsWellFormedUriString(uri, UriKind.Absolute) Then
+                                                      If Not System.Uri.TryCreate(uri, UriKind.Absolute, Nothing) Then
                                                           Throw Fault(URLNotValid, "The URL is not valid.")
                                                       End If
                                                       Return NewFavorite(Parent, FriendlyName, uri)

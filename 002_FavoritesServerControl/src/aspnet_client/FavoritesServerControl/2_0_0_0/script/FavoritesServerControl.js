@@ -57,6 +57,6 @@ function HandleDrop(uniqueID) {
     event.preventDefault();
     if (!gsInFavCtrlDrag) return;
     gsInFavCtrlDrag = false;
-    var target = event.target.closest('[CatID]');
+    var target = (event.target.closest ? event.target : event.target.parentNode).closest('[CatID]');
     FavoritesPost(uniqueID, event.ctrlKey ? 'CopyFavorite' : 'MoveFavorite', { FavID: gsDragFavID, CatID: target.getAttribute('CatID') });
 }

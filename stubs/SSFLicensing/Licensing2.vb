@@ -52,7 +52,7 @@ Public Class Licensing2Class
     End Function
 
     'The licensee record of this name and password, or Nothing
-    Public Shared Function FindLicensee(ByVal Doc As XmlDocument, ByVal Name As String, ByVal Password As String) As XmlElement
+    Private Shared Function FindLicensee(ByVal Doc As XmlDocument, ByVal Name As String, ByVal Password As String) As XmlElement
         Dim Licensee As XmlElement
         For Each Licensee In Doc.DocumentElement.SelectNodes("Licensee")
             If Licensee.GetAttribute("name") = Name And Licensee.GetAttribute("password") = Password And Password <> "" Then

@@ -21,11 +21,7 @@ Public Class Account2
 
     'Runs one call on the data of the person named, records its outcome and saves the data
     Private Function Run(ByVal Method As String, ByVal PassportID As String, ByVal Work As Func(Of XmlElement, Object)) As Object
-        Dim Key As String = Nothing
-        If Not LicenseeKeyHeaderValue Is Nothing Then
-            Key = LicenseeKeyHeaderValue.licenseeKey
-        End If
-        Dim Licensee As String = LicenseeOf(Key)
+        Dim Licensee As String = LicenseeOf(If(LicenseeKeyHeaderValue Is Nothing, Nothing, LicenseeKeyHeaderValue.licenseeKey))
         Dim Outcome As Integer = 0
         SyncLock Store.Lock
             Dim Doc As XmlDocument = Load()
@@ -68,10 +64,7 @@ Public Class Account2
 
     Private ReadOnly Property PassportID() As String
         Get
-            If PassportIDHeaderValue Is Nothing Then
-                Return Nothing
-            End If
-            Return PassportIDHeaderValue.passportID
+            Return If(PassportIDHeaderValue Is Nothing, Nothing, PassportIDHeaderValue.passportID)
         End Get
     End Property
 

@@ -18,11 +18,7 @@ Public Class Report2
 
     'The Person or Call elements of the key's licensee, from the saved data
     Private Function Records(ByVal Kind As String) As List(Of XmlElement)
-        Dim Key As String = Nothing
-        If Not LicenseeKeyHeaderValue Is Nothing Then
-            Key = LicenseeKeyHeaderValue.licenseeKey
-        End If
-        Dim Licensee As String = LicenseeOf(Key)
+        Dim Licensee As String = LicenseeOf(If(LicenseeKeyHeaderValue Is Nothing, Nothing, LicenseeKeyHeaderValue.licenseeKey))
         Records = New List(Of XmlElement)
         Dim Record As XmlElement
         SyncLock Store.Lock

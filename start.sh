@@ -28,7 +28,7 @@ cat >"$SCRATCH_DIR/nginx/nginx.conf" <<CONF
 $([ "$(id -u)" = 0 ] && echo "user root;")
 daemon off; pid $SCRATCH_DIR/nginx/nginx.pid; error_log $SCRATCH_DIR/nginx/error.log;
 events {}
-http { include /etc/nginx/mime.types; access_log off;
+http { include /etc/nginx/mime.types; access_log off; charset utf-8;
   client_body_temp_path $SCRATCH_DIR/nginx/body; fastcgi_temp_path $SCRATCH_DIR/nginx/fastcgi;
   proxy_temp_path $SCRATCH_DIR/nginx/proxy; uwsgi_temp_path $SCRATCH_DIR/nginx/uwsgi; scgi_temp_path $SCRATCH_DIR/nginx/scgi;
   $servers }

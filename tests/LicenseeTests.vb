@@ -55,10 +55,12 @@ Public Class LicenseeTests
         LogOn(Page, "SeltaRel", "seltarel-pass")
         Assert.Contains("value=""Ada Admin""", Page.Html)
         Assert.Equal("SeltaRel", Page.Text("LicenseeName"))
-        Page.Post(New Dictionary(Of String, String) From {{"City", "Shelbyville"}, {"Submit", "Save"}})
+        'a browser posts the form in the charset that the page names
+        Assert.Contains("charset=utf-8", Page.ContentType)
+        Page.Post(New Dictionary(Of String, String) From {{"City", "Zürich"}, {"Submit", "Save"}})
         Assert.Contains("successfully been saved", Page.Text("SuccessString"))
         Page.Get(Site & "Change.aspx")
-        Assert.Contains("value=""Shelbyville""", Page.Html)
+        Assert.Contains("value=""Zürich""", Page.Html)
         Assert.Contains("value=""Ada Admin""", Page.Html)
     End Sub
 

@@ -52,6 +52,7 @@ Public Class ReportTests
         Pick(Page, Date.Today.AddMonths(-1).AddDays(5 - Date.Today.Day))
         Assert.Equal("Total Users: 0", Page.Text("TotalUsers"))
         Assert.Equal("Users Added This Week: 0", Page.Text("NewUsers"))
+        Assert.Equal("Average Number of Favorites Per User: 0", Page.Text("AverageFavorites"))
         Assert.DoesNotContain("GetFavorites", Page.Html)
     End Sub
 

@@ -60,6 +60,7 @@ Public Class Browser
     Private ReadOnly Client As HttpClient
     Public Html As String
     Public Url As Uri
+    Public ContentType As String
 
     Public Sub New()
         Client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True})
@@ -81,6 +82,7 @@ Public Class Browser
     Private Function Take(ByVal Response As HttpResponseMessage) As String
         Html = Response.Content.ReadAsStringAsync().Result
         Url = Response.RequestMessage.RequestUri
+        ContentType = Response.Content.Headers.ContentType?.ToString()
         Assert.True(Response.IsSuccessStatusCode, Url.ToString() & " answered " & CInt(Response.StatusCode) & ": " & Html)
         Return Html
     End Function

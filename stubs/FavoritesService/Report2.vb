@@ -51,14 +51,14 @@ Public Class Report2
         For Each Person In Persons
             If Person.GetAttribute("added") < Store.Day(Start.AddDays(7)) Then
                 Stats.TotalUsers += 1
+                Favorites += Person.SelectNodes(".//Favorite").Count
             End If
             If InWeek(Person.GetAttribute("added"), Start) Then
                 Stats.NewUsers += 1
             End If
-            Favorites += Person.SelectNodes(".//Favorite").Count
         Next
-        If Persons.Count > 0 Then
-            Stats.AvgFavorites = Favorites \ Persons.Count
+        If Stats.TotalUsers > 0 Then
+            Stats.AvgFavorites = Favorites \ Stats.TotalUsers
         End If
         Dim Days(6) As Rep.DailyStatsType
         Dim i As Integer

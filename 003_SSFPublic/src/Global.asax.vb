@@ -49,6 +49,16 @@ Public Class [Global]
 
     End Sub
 
+    Sub Application_EndRequest(ByVal sender As Object, ByVal e As EventArgs)
+
+        ' Under Mono, a Response.Redirect inside On Error Resume Next leaves its thread abort
+        ' pending, to strike a later request on the same thread; it ends with this request
+        If (Threading.Thread.CurrentThread.ThreadState And Threading.ThreadState.AbortRequested) <> 0 Then
+            Threading.Thread.ResetAbort()
+        End If
+
+    End Sub
+
     Sub Application_Error(ByVal sender As Object, ByVal e As EventArgs)
 
         ' Fires when an error occurs

@@ -95,6 +95,15 @@ Public Class FavoritesTests
         Assert.Contains("href=""" & Home & """>SeltaRel Home</a>", Page.Html)
         Page.Get(Home)
         Assert.Contains(">SeltaRel Home</a>", Page.Html)
+
+        'the link hands on an address with a quote and ampersands whole, once the browser has unescaped it
+        Dim Address As String = Home & "?q=O'Brien&page=2"
+        Page.Get(Address)
+        Dim Link As String = Uri.UnescapeDataString(WebUtility.HtmlDecode(Regex.Match(Page.Html, "href=""javascript:([^""]*AddToFavorites[^""]*)""").Groups(1).Value))
+        Dim Literal As Match = Regex.Match(Link, "\+ '&([^']*)'\)$")
+        Assert.True(Literal.Success, Link)
+        Page.PostBack(Control, "AddToFavorites&Quoted&" & Literal.Groups(1).Value)
+        Assert.Equal(Address, WebUtility.HtmlDecode(Regex.Match(Page.Html, "href=""([^""]*)"">Quoted</a>").Groups(1).Value))
     End Sub
 
     <Fact>

@@ -62,6 +62,17 @@ Public Class LicenseeTests
         Page.Get(Site & "Change.aspx")
         Assert.Contains("value=""Zürich""", Page.Html)
         Assert.Contains("value=""Ada Admin""", Page.Html)
+
+        'a back office out of reach shows its error and offers no save over the record
+        Dim Data As String = Path.Combine(SystemFixture.Scratch, "licensees.xml")
+        File.Move(Data, Data & ".away")
+        Try
+            Page.Get(Site & "Change.aspx")
+        Finally
+            File.Move(Data & ".away", Data)
+        End Try
+        Assert.NotEqual("", Page.Text("SubmitErrorText"))
+        Assert.Matches("<input(?=[^>]*name=""Submit"")[^>]*disabled", Page.Html)
     End Sub
 
     <Theory>

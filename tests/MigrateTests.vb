@@ -6,9 +6,13 @@ Imports Xunit
 Public Class MigrateTests
     Private Const Page As String = SystemFixture.SeltaRel & "migrate.aspx"
 
-    Private Shared Sub Migrate(ByVal Browser As Browser)
+    Private Shared Sub Submit(ByVal Browser As Browser, ByVal Person As String, ByVal Password As String)
         Browser.Get(Page)
-        Browser.Post(New Dictionary(Of String, String) From {{"P1Username", "phaseone"}, {"P1Password", "secret"}, {"SubmitMigrate", "Migrate"}})
+        Browser.Post(New Dictionary(Of String, String) From {{"P1Username", Person}, {"P1Password", Password}, {"SubmitMigrate", "Migrate"}})
+    End Sub
+
+    Private Shared Sub Migrate(ByVal Browser As Browser)
+        Submit(Browser, "phaseone", "secret")
         Assert.Equal("", Browser.Text("ErrorMessage"))
     End Sub
 
@@ -27,6 +31,23 @@ Public Class MigrateTests
         Migrate(Browser)
         Assert.Contains(">Phase I Root Category</span>", Browser.Html)
         Assert.Contains(">_Phase I Root Category</span>", Browser.Html)
+    End Sub
+
+    <Fact>
+    Public Sub WrongPhaseIPasswordMigratesNothing()
+        Dim Browser As Browser = FavoritesTests.SignedIn("intruder")
+        Assert.Contains("answered 500", Assert.ThrowsAny(Of Exception)(Sub() Submit(Browser, "phaseone", "wrong")).Message)
+        Browser.Get(FavoritesTests.Home)
+        Assert.DoesNotContain("Phase I Root Category", Browser.Html)
+    End Sub
+
+    <Fact>
+    Public Sub FolderThatFailsKeepsItsFavoritesOutOfTheRoot()
+        Dim Browser As Browser = FavoritesTests.SignedIn("longnamer")
+        Submit(Browser, "longnames", "secret")
+        Assert.Equal("An error occured migrating your Phase I favorites.  Try again later.", Browser.Text("ErrorMessage"))
+        Assert.Contains(">Phase I Root Category</span>", Browser.Html)
+        Assert.DoesNotContain(">Stray</a>", Browser.Html)
     End Sub
 
     <Fact>

@@ -80,7 +80,7 @@ Public Class migrate
         End If
 
         wwwold1Account.Url = phaseIAccountUrl
-        Dim PhaseIFavoritesAsXml As String = wwwold1Account.GetFavorites(LicenseKey, P1Username.Text)
+        Dim PhaseIFavoritesAsXml As String = wwwold1Account.GetFavorites(LicenseKey, P1Username.Text, P1Password.Value)
 
         Dim phaseIXml As New XmlDocument
         phaseIXml.XmlResolver = Nothing
@@ -135,6 +135,7 @@ Public Class migrate
                     Continue While
                 Else
                     ErrorMessage.Text = "An error occured migrating your Phase I favorites.  Try again later."
+                    Exit Sub
                 End If
             End Try
             Exit While

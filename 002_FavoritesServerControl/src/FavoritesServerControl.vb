@@ -22,6 +22,7 @@ Public Class FavoritesServerControl
     Private Const NO_FAVORITES As String = "<font color='red'>Favorites Unavailable</font>"
     Private Const SUPPORTING_FILES_PATH As String = "/aspnet_client/FavoritesServerControl/2_0_0_0/"
     Private LicenseKey As String
+    Private LoggedOn As Boolean
     Private AccountProxy As Account2
 
     Private PromptToAddUser As Boolean = False
@@ -114,6 +115,11 @@ Public Class FavoritesServerControl
         If Not LicenseKey Is Nothing Then
             Return True
         End If
+        'a key that the service refuses again after a new logon is not logged on for once more
+        If LoggedOn Then
+            Return False
+        End If
+        LoggedOn = True
         Page.Application.Lock()
 
         Dim LogonProxy As New Logon
@@ -227,7 +233,7 @@ Public Class FavoritesServerControl
                 If Not Passport.IsAuthenticated Then
                     Passport.LoginUser(ThisUrl, 14400, True, Nothing, 1033, Context.Request.ServerVariables("SERVER_NAME"), 0, False, Nothing)
                 End If
-                AddFavorite(title, ArgumentBag(ArgumentBag.Length - 1), 0)
+                AddFavorite(title, Uri.UnescapeDataString(ArgumentBag(ArgumentBag.Length - 1)), 0)
                 DataBind()
             Case "OrganizeFavorites"
                 If Not Passport.IsAuthenticated Then
@@ -717,10 +723,12 @@ Public Class FavoritesServerControl
             writer.AddStyleAttribute(HtmlTextWriterStyle.FontFamily, "Verdana, Arial, Helvetica, sans-serif")
             writer.AddStyleAttribute(HtmlTextWriterStyle.FontSize, "xsmall")
             Try
+                'the address goes escaped, so that it holds no quote or ampersand; %25 because the
+                'browser unescapes a javascript: link once before it runs it
                 writer.AddAttribute(HtmlTextWriterAttribute.Href, _
                     "javascript:__doPostBack('" & UniqueID & _
                     "', 'AddToFavorites&' + document.title + '&" & _
-                    Page.Request.Url.AbsoluteUri & "')")
+                    Replace(Uri.EscapeDataString(Page.Request.Url.AbsoluteUri), "%", "%25") & "')")
             Catch e As Exception
                 writer.AddAttribute(HtmlTextWriterAttribute.Href, "http://msdn.microsoft.com")
             End Try

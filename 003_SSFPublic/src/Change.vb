@@ -83,10 +83,14 @@ Inherits System.Web.UI.Page
             ' through a return value.
             cLic.GetLicenseeInfo(Session.Item("LicenseName"), Session.Item("LicensePassword"), lD)
             ' Error number 1018 from GetLicenseeInfo is the one case this page treats as a
-            ' rejected logon; it sends the user back to logon with the same return page.
+            ' rejected logon; it sends the user back to logon with the same return page. Any other
+            ' error is shown, and no save is offered over the record that could not be read.
             If Err.Number = 1018 Then
                 Session.Item("LogonReturnPage") = "Change.aspx"
                 Response.Redirect("Logon.aspx")
+            ElseIf Err.Number <> 0 Then
+                SubmitErrorText.Text = Err.Description
+                Submit.Enabled = False
             End If
             ' The heading shows the name held in the session, not a field of the fetched record.
             LicenseeName.Text = Session.Item("LicenseName")

@@ -77,6 +77,7 @@ Public Class Logon
             Session("LicenseName") = Name.Text
             Session("LicensePassword") = Password.Value
             ReturnPage = CStr(Session("LogonReturnPage"))
+            If ReturnPage Is Nothing Then ReturnPage = "Default.aspx"
             Session.Remove("LogonReturnPage")
             Response.Redirect(ReturnPage)
         End If

@@ -14,19 +14,21 @@ Public Class URIReportParser
         'Parse an array of FavoriteStats child nodes
         Dim Doc As New XmlDocument
         Doc.LoadXml(Input)
-        StartDate = Doc.DocumentElement.SelectSingleNode("FavoritesReport/StartDate").Value
-        EndDate = Doc.DocumentElement.SelectSingleNode("FavoritesReport/EndDate").Value
+        StartDate = Doc.DocumentElement.SelectSingleNode("FavoritesReport/StartDate").InnerText
+        EndDate = Doc.DocumentElement.SelectSingleNode("FavoritesReport/EndDate").InnerText
         Dim FavoriteStatList As XmlNodeList
         FavoriteStatList = Doc.DocumentElement.SelectNodes("FavoritesReport/FavoriteStats")
         Dim FavoriteStat As XmlNode
         Dim Record As URIReportRecord
-        ' One record is built per FavoriteStats node, and an input without such nodes runs the
-        ' loop zero times.
+        ' One record is built per FavoriteStats node and kept in the next empty place of
+        ' URIRecords, and an input without such nodes runs the loop zero times.
+        ReDim URIRecords(FavoriteStatList.Count - 1)
         For Each FavoriteStat In FavoriteStatList
             Record = New URIReportRecord
-            Record.URI = FavoriteStat.SelectSingleNode("FavURI").Value
-            Record.TotalUsers = FavoriteStat.SelectSingleNode("TotalUsers").Value
-            Record.NewUsers = FavoriteStat.SelectSingleNode("NewUsers").Value
+            Record.URI = FavoriteStat.SelectSingleNode("FavURI").InnerText
+            Record.TotalUsers = FavoriteStat.SelectSingleNode("TotalUsers").InnerText
+            Record.NewUsers = FavoriteStat.SelectSingleNode("NewUsers").InnerText
+            URIRecords(Array.IndexOf(URIRecords, Nothing)) = Record
         Next
 
 

@@ -25,7 +25,7 @@ Public Class LicenseeLogon
     End Function
 End Class
 
-'The Phase I Logon and Account services that migrate.aspx reads; Phase I people come from App_Data/PhaseI.xml
+'The Phase I Logon and Account services that migrate.aspx reads; Phase I people and their passwords come from App_Data/PhaseI.xml
 <WebService(Namespace:="http://www.seltarel.com/ssf/2001/08/wsdl/")> _
 Public Class PhaseILogon
     Inherits WebService
@@ -41,16 +41,16 @@ Public Class PhaseIAccount
     Inherits WebService
 
     <WebMethod(), SoapRpcMethod("http://www.seltarel.com/ssf/2001/08/action/Account.GetFavorites", RequestNamespace:="http://www.seltarel.com/ssf/2001/08/message/", ResponseNamespace:="http://www.seltarel.com/ssf/2001/08/message/")> _
-    Public Function GetFavorites(ByVal LicenseKey As String, ByVal UserName As String) As <SoapElement("Result")> String
+    Public Function GetFavorites(ByVal LicenseKey As String, ByVal UserName As String, ByVal Password As String) As <SoapElement("Result")> String
         LicenseeOf(LicenseKey)
         Dim PhaseI As New System.Xml.XmlDocument
         PhaseI.Load(Server.MapPath("~/App_Data/PhaseI.xml"))
         Dim Person As System.Xml.XmlElement
         For Each Person In PhaseI.DocumentElement.SelectNodes("Person")
-            If Person.GetAttribute("name") = UserName Then
+            If Person.GetAttribute("name") = UserName And Person.GetAttribute("password") = Password Then
                 Return Person.SelectSingleNode("Category").OuterXml
             End If
         Next
-        Throw Fault(PersonUnknown, "The Phase I user is not known.")
+        Throw Fault(PersonUnknown, "The Phase I user name or password is not valid.")
     End Function
 End Class

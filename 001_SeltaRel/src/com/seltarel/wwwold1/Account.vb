@@ -17,8 +17,8 @@ Namespace com.seltarel.wwwold1
         End Sub
 
         <System.Web.Services.Protocols.SoapRpcMethodAttribute("http://www.seltarel.com/ssf/2001/08/action/Account.GetFavorites", RequestNamespace:="http://www.seltarel.com/ssf/2001/08/message/", ResponseNamespace:="http://www.seltarel.com/ssf/2001/08/message/")>  _
-        Public Function GetFavorites(ByVal LicenseKey As String, ByVal UserName As String) As <System.Xml.Serialization.SoapElementAttribute("Result")> String
-            Dim results() As Object = Me.Invoke("GetFavorites", New Object() {LicenseKey, UserName})
+        Public Function GetFavorites(ByVal LicenseKey As String, ByVal UserName As String, ByVal Password As String) As <System.Xml.Serialization.SoapElementAttribute("Result")> String
+            Dim results() As Object = Me.Invoke("GetFavorites", New Object() {LicenseKey, UserName, Password})
             Return CType(results(0),String)
         End Function
     End Class

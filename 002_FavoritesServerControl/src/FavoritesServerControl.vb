@@ -312,7 +312,7 @@ Public Class FavoritesServerControl
             AccountProxy.AddUser(Passport.Name, EmailAddress)
             AddUser = True
         Catch e As SoapException
-            Dim ErrorNumber As Integer = FavoritesError(CType(e, SoapException))
+            Dim ErrorNumber As Integer = FavoritesError(e)
             Select Case ErrorNumber
                 Case 1002
                     ClearLicenseKey()
@@ -347,7 +347,7 @@ Public Class FavoritesServerControl
         Try
             Return AccountProxy.GetFavorites()
         Catch e As SoapException
-            Select Case FavoritesError(CType(e, SoapException))
+            Select Case FavoritesError(e)
                 Case 1002
                     ClearLicenseKey()
                     Return GetFavorites()
@@ -368,7 +368,7 @@ Public Class FavoritesServerControl
         Try
             AccountProxy.DeleteFavorite(FavID)
         Catch e As SoapException
-            Select Case FavoritesError(CType(e, SoapException))
+            Select Case FavoritesError(e)
                 Case 1002
                     ClearLicenseKey()
                     DeleteFavorite(FavID)
@@ -390,7 +390,7 @@ Public Class FavoritesServerControl
         Try
             AccountProxy.DeleteCategory(CatID)
         Catch e As SoapException
-            Select Case FavoritesError(CType(e, SoapException))
+            Select Case FavoritesError(e)
                 Case 1002
                     ClearLicenseKey()
                     DeleteCategory(CatID)
@@ -409,11 +409,10 @@ Public Class FavoritesServerControl
     Private Function AddFavorite(ByVal FriendlyName As String, ByVal URI As String, ByVal CategoryID As Long)
         DisplayStatus = Nothing
         InitKeyAndProxy()
-        Dim RetVal As Integer
         Try
-            RetVal = AccountProxy.AddFavorite(FriendlyName, URI, CategoryID)
+            AccountProxy.AddFavorite(FriendlyName, URI, CategoryID)
         Catch e As SoapException
-            Select Case FavoritesError(CType(e, SoapException))
+            Select Case FavoritesError(e)
                 Case 1002
                     ClearLicenseKey()
                     AddFavorite(FriendlyName, URI, CategoryID)
@@ -450,7 +449,7 @@ Public Class FavoritesServerControl
         Try
             AccountProxy.CopyFavoriteToNewCategory(FavID, CatID)
         Catch e As SoapException
-            Select Case FavoritesError(CType(e, SoapException))
+            Select Case FavoritesError(e)
                 Case 1002
                     ClearLicenseKey()
                     CopyFavorite(FavID, CatID)
@@ -476,7 +475,7 @@ Public Class FavoritesServerControl
         Try
             AccountProxy.MoveFavorite(FavID, CatID)
         Catch e As SoapException
-            Select Case FavoritesError(CType(e, SoapException))
+            Select Case FavoritesError(e)
                 Case 1002
                     ClearLicenseKey()
                     MoveFavorite(FavID, CatID)
@@ -502,7 +501,7 @@ Public Class FavoritesServerControl
         Try
             AccountProxy.AddCategory(ParentID, CatName)
         Catch e As SoapException
-            Select Case FavoritesError(CType(e, SoapException))
+            Select Case FavoritesError(e)
                 Case 1002
                     ClearLicenseKey()
                     AddCategory(ParentID, CatName)
@@ -530,7 +529,7 @@ Public Class FavoritesServerControl
         Try
             AccountProxy.RenameCategory(ID, NewName)
         Catch e As SoapException
-            Select Case FavoritesError(CType(e, SoapException))
+            Select Case FavoritesError(e)
                 Case 1002
                     'used the wrong licensee key...try to get another one.
                     ClearLicenseKey()
@@ -559,7 +558,7 @@ Public Class FavoritesServerControl
         Try
             AccountProxy.RenameFavorite(ID, NewName)
         Catch e As SoapException
-            Select Case FavoritesError(CType(e, SoapException))
+            Select Case FavoritesError(e)
                 Case 1002
                     'used the wrong licensee key...try to get another one.
                     ClearLicenseKey()
@@ -638,7 +637,7 @@ Public Class FavoritesServerControl
         writer.RenderBeginTag(HtmlTextWriterTag.Img)
         writer.RenderEndTag()
         If Passport.IsAuthenticated And Not PromptToAddUser Then
-            Dim UserName As New String(CType("Favorites for ", Char()))
+            Dim UserName As String = "Favorites for "
             If Passport("Nickname") Is Nothing Or Passport("Nickname") = "" Then
                 If Passport("FirstName") Is Nothing Or Passport("FirstName") = "" Then
                     UserName &= "Passport User"

@@ -171,11 +171,11 @@ Public Class FavoritesServerControl
 
     Private Function FavoritesError(ByVal e As SoapException) As Integer
         If e.Detail Is Nothing Then
-            Return 0
+            Return FavoritesException.Success
         ElseIf IsNumeric(e.Detail.InnerText) Then
             Return CInt(e.Detail.InnerText)
         Else
-            Return 0
+            Return FavoritesException.Success
         End If
     End Function
 
@@ -508,7 +508,7 @@ Public Class FavoritesServerControl
                     Exit Sub
                 Case 1012
                     DisplayStatus = "The Parent Category does not exist."
-                Case 1014
+                Case FavoritesException.ObjectAlreadyExists
                     DisplayStatus = "There is already a category with that name in this parent category."
                 Case 1016
                     DisplayStatus = "The category name cannot be empty"
@@ -537,7 +537,7 @@ Public Class FavoritesServerControl
                     Exit Sub
                 Case 1012
                     DisplayStatus = "The Category does not exist."
-                Case 1014
+                Case FavoritesException.ObjectAlreadyExists
                     DisplayStatus = "There is already a category with that name in this parent category."
                 Case 1016
                     DisplayStatus = "The category name cannot be empty"
@@ -876,7 +876,7 @@ Public Class FavoritesServerControl
 
         writer.AddAttribute(HtmlTextWriterAttribute.Src, ImagePath("1ptrans.gif"))
         writer.AddAttribute(HtmlTextWriterAttribute.Height, "1")
-        writer.AddAttribute(HtmlTextWriterAttribute.Width, CStr(depth * 10))
+        writer.AddAttribute(HtmlTextWriterAttribute.Width, CStr(depth * PIXEL_INDENT))
         writer.RenderBeginTag(HtmlTextWriterTag.Img)
         writer.RenderEndTag()
 
@@ -941,7 +941,7 @@ Public Class FavoritesServerControl
         writer.AddAttribute("CatID", CStr(Category.CatID))
         writer.AddAttribute(HtmlTextWriterAttribute.Src, ImagePath("1ptrans.gif"))
         writer.AddAttribute(HtmlTextWriterAttribute.Height, "1")
-        writer.AddAttribute(HtmlTextWriterAttribute.Width, CStr(Depth * 10))
+        writer.AddAttribute(HtmlTextWriterAttribute.Width, CStr(Depth * PIXEL_INDENT))
         writer.RenderBeginTag(HtmlTextWriterTag.Img)
         writer.RenderEndTag()
 

@@ -43,8 +43,8 @@ Public Class migrate
 
     Private Sub SubmitMigrate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SubmitMigrate.Click
 
-        Dim wwwoldHome As com.seltarel.wwwold.Logon
-        Dim wwwold1Account As com.seltarel.wwwold1.Account
+        Dim phaseILogonService As com.seltarel.wwwold.Logon
+        Dim phaseIAccount As com.seltarel.wwwold1.Account
 
 
         Dim PassportIdent As PassportIdentity = CType(Page.User.Identity, PassportIdentity)
@@ -57,7 +57,7 @@ Public Class migrate
         'get the license key for phase I
         Dim LicenseeName As String = System.Configuration.ConfigurationSettings.AppSettings.Item("FavoritesServicePhaseILicenseeName")
         Dim LicenseePassword As String = System.Configuration.ConfigurationSettings.AppSettings.Item("FavoritesServicePhaseILicenseePassword")
-        wwwoldHome = New com.seltarel.wwwold.Logon
+        phaseILogonService = New com.seltarel.wwwold.Logon
         Dim phaseILogonUrl As String = System.Configuration.ConfigurationSettings.AppSettings.Item("FavoritesServicePhaseILogonServiceUrl")
 
         If (LicenseeName Is Nothing Or LicenseeName = String.Empty Or LicenseePassword Is Nothing Or LicenseePassword = String.Empty Or phaseILogonUrl Is Nothing Or phaseILogonUrl = String.Empty) Then
@@ -65,13 +65,13 @@ Public Class migrate
             Exit Sub
         End If
 
-        wwwoldHome.Url = phaseILogonUrl
-        LicenseKey = wwwoldHome.LicenseKeyLogon(LicenseeName, LicenseePassword)
+        phaseILogonService.Url = phaseILogonUrl
+        LicenseKey = phaseILogonService.LicenseKeyLogon(LicenseeName, LicenseePassword)
 
         '---------------------------
         '- Get the Phase I Favorites
         '--------------------------
-        wwwold1Account = New com.seltarel.wwwold1.Account
+        phaseIAccount = New com.seltarel.wwwold1.Account
         Dim phaseIAccountUrl As String = System.Configuration.ConfigurationSettings.AppSettings.Item("FavoritesServicePhaseIAccountServiceUrl")
 
         If (phaseIAccountUrl Is Nothing Or phaseIAccountUrl = String.Empty) Then
@@ -79,8 +79,8 @@ Public Class migrate
             Exit Sub
         End If
 
-        wwwold1Account.Url = phaseIAccountUrl
-        Dim PhaseIFavoritesAsXml As String = wwwold1Account.GetFavorites(LicenseKey, P1Username.Text, P1Password.Value)
+        phaseIAccount.Url = phaseIAccountUrl
+        Dim PhaseIFavoritesAsXml As String = phaseIAccount.GetFavorites(LicenseKey, P1Username.Text, P1Password.Value)
 
         Dim phaseIXml As New XmlDocument
         phaseIXml.XmlResolver = Nothing

@@ -115,7 +115,7 @@ Public Class FavoritesServerControl
         If Not LicenseKey Is Nothing Then
             Return True
         End If
-        'a key that the service refuses again after a new logon is not logged on for once more
+        'logs on at most once a request, so that a key the service refuses again ends the retries
         If LoggedOn Then
             Return False
         End If
